@@ -85,11 +85,11 @@ Public MustInherit Class TTBaseExportData
     Public Shared Function getCorrectValue(valueType As eValueType) As String
         Dim correctValue As String = Nothing
         Select Case valueType
-            Case eValueType.CorrectValue
+            Case eValueType.Correct
                 correctValue = CORRECT_VALUE
-            Case eValueType.incorrectValue
+            Case eValueType.Incorrect
                 correctValue = INCORRECT_VALUE
-            Case eValueType.noValue
+            Case eValueType.NoValue
                 correctValue = NO_VALUE
         End Select
 
@@ -103,7 +103,7 @@ Public MustInherit Class TTBaseExportData
         ' Any kind not listed returns Nothing.
         Select Case question.TPQuestionType
 
-            Case eQuestionType.MC
+            Case eQuestionType.SingleResponse
                 ' MC is a base for several kinds, so the flags decide the code. The order matters:
                 ' a question with more than one flag set gets the first match (group, then team,
                 ' then true/false). The DirectCast throws if an MC question does not implement
@@ -120,21 +120,21 @@ Public MustInherit Class TTBaseExportData
                 Else
                     questionTypeCode = MULTIPLE_CHOICE_SINGLE_RESPONSE
                 End If
-            Case eQuestionType.MR
+            Case eQuestionType.MultiResponse
                 questionTypeCode = MULTIPLE_CHOICE_MULTIPLE_RESPONSE
-            Case eQuestionType.SA
+            Case eQuestionType.ShortAnswer
                 questionTypeCode = SHORT_ANSWER
-            Case eQuestionType.ES
+            Case eQuestionType.Essay
                 questionTypeCode = ESSAY
-            Case eQuestionType.NR
+            Case eQuestionType.Numeric
                 questionTypeCode = NUMERIC_RESPONSE
-            Case eQuestionType.PR
+            Case eQuestionType.PriorityRanking
                 questionTypeCode = PRIORITY_RANKING
-            Case eQuestionType.MG
+            Case eQuestionType.Matching
 
                 questionTypeCode = MATCHING
             ' Both of these values map to the same code.
-            Case eQuestionType.MTM, CType(1000, eQuestionType)
+            Case eQuestionType.M2M, CType(1000, eQuestionType)
                 questionTypeCode = MOMENT_TO_MOMENT
         End Select
         Return questionTypeCode
