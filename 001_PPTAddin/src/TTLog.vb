@@ -22,7 +22,7 @@ Public Module TTLog
     Try
       ' Keeps at most 20 "tpa *" files before a new one is added; any error is ignored and leaves
       ' the logs as they are.
-      Dim files = IO.Directory.GetFiles(logDirectory, "tpa *.*").ToList
+      Dim files = IO.Directory.GetFiles(logDirectory, "tpa *.*").OrderBy(Function(f) f).ToList
       While (files.Count > maxLogCount)
         IO.File.Delete(files(0))
         files.RemoveAt(0)
@@ -82,6 +82,10 @@ Public Module TTLog
     ErrorEvent = 1
     ActionEvent = 2
     DataEvent = 3
+    Information = 4
+    Warning = 5
+    [Error] = 6
+    FunctionEntry = 7
   End Enum
 
   Public Enum LogEventDetail

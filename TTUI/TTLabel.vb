@@ -1,0 +1,3 @@
+Public Class TTLabel
+    Inherits Label
+End Class
