@@ -51,6 +51,7 @@ Public Class SessionLogOptions : Inherits BaseReportOptions
         chkSessionEvents.Checked = g_oSettings.ShowSessionEvents
         chkMessaging.Checked = g_oSettings.ShowMessaging
         chkParticipants.Checked = g_oSettings.ShowParticipantEvents
+        chkResponseEvents.Checked = g_oSettings.ShowResponseEvents
         ' The filter starts cleared each time the panel is built, matching the "All Participants"
         ' entry selected after binding.
         g_oSettings.ResponderFilter = Nothing

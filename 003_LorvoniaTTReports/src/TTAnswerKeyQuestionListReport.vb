@@ -151,9 +151,9 @@ Public Class TTAnswerKeyQuestionListReport
     ''' row keeps its answer column.
     ''' </summary>
     Private Sub AddCorrectAnswer(ByVal question As ITTQuestion)
-        If question.TPQuestionType = TTQuestionType.MultipleChoice OrElse question.TPQuestionType = TTQuestionType.TrueFalse OrElse question.TPQuestionType = TTQuestionType.Matching Then
+        If question.TPQuestionType = TTQuestionType.SingleResponse OrElse question.TPQuestionType = TTQuestionType.MultiResponse OrElse question.TPQuestionType = TTQuestionType.Matching Then
             AddCorrectAnswer(CType(question, ITTMultiChoiceQuestion))
-        ElseIf question.TPQuestionType = TTQuestionType.NumericResponse Then
+        ElseIf question.TPQuestionType = TTQuestionType.Numeric Then
             AddCorrectAnswer(CType(question.Base, NumericResponseQuestion))
         ElseIf question.TPQuestionType = TTQuestionType.ShortAnswer Then
             AddCorrectAnswer(CType(question.Base, ShortAnswerQuestion))
@@ -256,7 +256,7 @@ Public Class TTAnswerKeyQuestionListReport
     ''' <summary>
     ''' This report supplies no export data.
     ''' </summary>
-    Protected Overrides Function InitializeExportData() As TTJavaLibrary.TTBaseReportExportData
+    Protected Overrides Function InitializeExportData() As TTJavaLibrary.TTBaseExportData
         Return Nothing
     End Function
 

@@ -146,7 +146,7 @@ Public Class TTSessionLogReport
             ' to 0 and "0" maps to 9. With numeric bullets the digit is used directly. Any other
             ' character is encoded and listed as it is.
             If Char.IsNumber(c) Then
-                If mcQuestion.BulletStyle <> TTBulletStyle.Numeric Then
+                If mcQuestion.BulletStyle <> eBulletStyle.Zero Then
                     index = (CInt(c.ToString) + 9) Mod 10
                 Else
                     index = CInt(c.ToString)
@@ -172,7 +172,7 @@ Public Class TTSessionLogReport
         For Each question As TTQuestion In _session.BaseSession.Questions
             ' mcQuestion stays Nothing for every other question type, so their responses are shown
             ' as raw text.
-            mcQuestion = IIf(question.BaseQuestionType = TTQuestionType.MultipleChoice, question, Nothing)
+            mcQuestion = IIf(question.BaseQuestionType = TTQuestionType.SingleResponse OrElse question.BaseQuestionType = TTQuestionType.MultiResponse, question, Nothing)
             qStruct1 = New LogEventStruct
             qStruct1._time = question.StartTime
             ' The opened entry is added before the question's responses and the closed entry after
@@ -274,7 +274,7 @@ Public Class TTSessionLogReport
         Return options
     End Function
 
-    Protected Overrides Function InitializeExportData() As TTJavaLibrary.TTBaseReportExportData
+    Protected Overrides Function InitializeExportData() As TTJavaLibrary.TTBaseExportData
         _exportData = New TTJavaLibrary.TTSessionLogExportData()
         Return _exportData
     End Function

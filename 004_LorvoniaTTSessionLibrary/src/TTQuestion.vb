@@ -100,11 +100,10 @@ Public Class MultiChoiceQuestion
         End Get
     End Property
 
-    Public ReadOnly Property IsGraded As Boolean Implements ITTMultiChoiceQuestion.IsGraded
-        Get
-            Return Answers.Exists(Function(a) a.IsCorrect)
-        End Get
-    End Property
+    ''' <summary>
+    ''' Whether the question is scored: the file's "graded" attribute, else whether an answer is correct.
+    ''' </summary>
+    Public Property IsGraded As Boolean Implements ITTMultiChoiceQuestion.IsGraded
 
     ''' <summary>
     ''' The bullet of the answer at a 0-based index in this question's bullet style.

@@ -148,6 +148,7 @@ Partial Public Class TTSession
                     mc.Answers.Add(New TTAnswer With {.Text = a.Value, .IsCorrect = a.@correct = "true"})
                 Next
                 If mc.Answers.Count = 0 Then Throw New FormatException("no answers")
+                mc.IsGraded = If(e.@graded Is Nothing, mc.Answers.Exists(Function(a) a.IsCorrect), e.@graded = "true")
                 mc.TrueFalse = e.@trueFalse = "true"
                 mc.Team = e.@team = "true"
                 mc.GroupAssignment = e.@groupAssignment = "true"
@@ -207,6 +208,7 @@ Partial Public Class TTSession
             Dim mc As MultiChoiceQuestion = CType(q, MultiChoiceQuestion)
             e.Add(If(mc.BulletStyle = eBulletStyle.Normal, Nothing, New XAttribute("bullets", mc.BulletStyle.ToString())), Flag("trueFalse", mc.TrueFalse), Flag("team", mc.Team), Flag("groupAssignment", mc.GroupAssignment))
             If mc.GroupName IsNot Nothing Then e.SetAttributeValue("groupName", mc.GroupName)
+            If mc.IsGraded <> mc.Answers.Exists(Function(a) a.IsCorrect) Then e.SetAttributeValue("graded", XmlConvert.ToString(mc.IsGraded))
             e.Add(From a In mc.Answers Select <answer correct=<%= Flag(a.IsCorrect) %>><%= a.Text %></answer>)
         End If
         If TypeOf q Is MatchingQuestion Then

@@ -197,7 +197,7 @@ Public Module RepositoryMigration
         repos.ApplicationDirectory = Application.ExecutablePath
         ' The install marker is looked up in the executable's own folder, so this check must
         ' stay before the next trim.
-        repos.ApplicationDirectory = repos.ApplicationDirectory.Substring(0, repos.ApplicationDirectory.LastIndexOf("\"))
+        repos.ApplicationDirectory = repos.ApplicationDirectory.Substring(0, repos.ApplicationDirectory.LastIndexOfAny({"\"c, "/"c}))
         If FileUtilities.Instance.FileExists(repos.ApplicationDirectory + "\install") Then
             repos.IsInstall = True
         End If
@@ -205,7 +205,7 @@ Public Module RepositoryMigration
         ' The stored application directory is one level higher and ends with a backslash. For
         ' example, "C:\Prog\App\bin\App.exe" is checked in "C:\Prog\App\bin" and stored as
         ' "C:\Prog\App\".
-        repos.ApplicationDirectory = repos.ApplicationDirectory.Substring(0, repos.ApplicationDirectory.LastIndexOf("\")) + "\"
+        repos.ApplicationDirectory = repos.ApplicationDirectory.Substring(0, repos.ApplicationDirectory.LastIndexOfAny({"\"c, "/"c})) + "\"
 
         Return repos
     End Function
@@ -293,7 +293,7 @@ Friend Class TP5Migrator
         ' Drops the leading backslash and the four-character extension, e.g.
         ' "\repositorylist.xml" (19 chars) becomes Substring(1, 14) = "repositorylist".
         ' originalFile must start with RepositoryDirectory.
-        If relativePath.StartsWith("\") Then
+        If relativePath.StartsWith("\") OrElse relativePath.StartsWith("/") Then
             relativePath = relativePath.Substring(1, relativePath.Length - 5)
         Else
             relativePath = relativePath.Substring(0, relativePath.Length - 4)
@@ -412,9 +412,9 @@ Friend Class TP5Migrator
     End Function
 
     Friend Overrides Sub EndMigration()
-        ' The marker is appended to RepositoryDirectory without a separator and has no
-        ' content; only its existence matters.
-        FileUtilities.Instance.FileWriteAllText(RepositoryDirectory + "migrated.dat", "")
+        ' The marker, where the detection looks for it, has no content; only its existence
+        ' matters.
+        FileUtilities.Instance.FileWriteAllText(RepositoryDirectory + "\migrated.dat", "")
     End Sub
 
 End Class
@@ -595,10 +595,10 @@ Friend Class TP7Migrator
                 ElseIf (file.Path.StartsWith(Repository._settingsBasedSessionsPath)) Then
                     newFileName = file.Path.Substring(Repository._settingsBasedSessionsPath.Length)
                 Else
-                    newFileName = file.Path.Substring(file.Path.LastIndexOf("\") + 1)
+                    newFileName = file.Path.Substring(file.Path.LastIndexOfAny({"\"c, "/"c}) + 1)
                 End If
 
-                If newFileName.StartsWith("\") Then
+                If newFileName.StartsWith("\") OrElse newFileName.StartsWith("/") Then
                     newFileName = newFileName.Substring(1)
                 End If
 
