@@ -46,6 +46,8 @@ Public Class RepositoryTests
         Repository._settingsBasedSessionsPath = Path.Combine(_root, "docs", "Sessions") & Sep
         Repository._repositoryConfig = New RepositoryConfig
         TTConfig._configFile = Path.Combine(_root, "region.config")
+        ' TTLog takes its folder once, at first use: the real one, as for the log tests.
+        PPTAddin.TTLog.LogTrace(PPTAddin.TTLog.LogEventType.DataEvent)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(_root, "config"))
         AddHandler Repository.DisplayMessage, AddressOf Answer
     End Sub

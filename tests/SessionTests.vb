@@ -27,7 +27,7 @@ Public Class SessionTests
     End Class
 
     Private Shared Function SampleFile() As String
-        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim folder As String = Path.GetDirectoryName(GetType(SessionTests).Assembly.Location)
         Do Until File.Exists(Path.Combine(folder, "examples", "sample-session.xml"))
             folder = Path.GetDirectoryName(folder)
         Loop
