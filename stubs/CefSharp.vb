@@ -149,7 +149,7 @@ Namespace CefSharp.WinForms
     End Class
 
     ' Events come on the request thread: for each load LoadingStateChanged(True), FrameLoadStart, then
-    ' FrameLoadEnd (any HTTP status; 200 for a file) or LoadError (no answer), LoadingStateChanged(False).
+    ' FrameLoadEnd (any HTTP status; 200 for a file; after LoadError (no answer) status 0), LoadingStateChanged(False).
     Public Class ChromiumWebBrowser
         Inherits Control
         Implements IWebBrowser, IBrowser, IMenuModel
@@ -237,6 +237,7 @@ Namespace CefSharp.WinForms
                 Catch ex As Exception
                     If gen <> _generation Then Exit Sub
                     RaiseEvent LoadError(Me, New LoadErrorEventArgs With {.FailedUrl = url, .ErrorText = ex.Message})
+                    RaiseEvent FrameLoadEnd(Me, New FrameLoadEndEventArgs With {.Url = url, .HttpStatusCode = 0})
                     Exit For
                 End Try
                 If gen <> _generation Then Exit Sub
