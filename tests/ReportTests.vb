@@ -78,19 +78,11 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub AnswerKeyShowsNumericValueOrRangeOrDash()
-        Assert.Equal({"Acceptable value: 5", "Range: {1, 10}", "-"}, AnswerKey(Q("type='Numeric' acceptable='5'", "") &
-            Q("type='Numeric' minimum='1' maximum='10'", "") & Q("type='Numeric'", "")))
-    End Sub
-
-    <Fact>
-    Public Sub AnswerKeyLeavesAnEmptyEntryForAMatchWithNoAnswer()
-        Assert.Equal({", a"}, AnswerKey(Q("type='Matching' bullets='LowerAlpha'", "<answer>x</answer><answer>y</answer><match>p</match><match answer='0'>q</match>")))
-    End Sub
-
-    <Fact>
-    Public Sub AnswerKeyGivesAnEmptyCellForAGradedQuestionWithNoCorrectAnswer()
-        Assert.Equal({""}, AnswerKey(Q("type='MultiResponse' graded='true'", "<answer/><answer/>")))
+    Public Sub AnswerKeyShowsWhatIsGivenWhenAnswersAreMissing()
+        Assert.Equal({"Acceptable value: 5", "Range: {1, 10}", "-", ", a", ""}, AnswerKey(Q("type='Numeric' acceptable='5'", "") &
+            Q("type='Numeric' minimum='1' maximum='10'", "") & Q("type='Numeric'", "") &
+            Q("type='Matching' bullets='LowerAlpha'", "<answer>x</answer><answer>y</answer><match>p</match><match answer='0'>q</match>") &
+            Q("type='MultiResponse' graded='true'", "<answer/><answer/>")))
     End Sub
 
     <Fact>
@@ -172,14 +164,17 @@ Public Class ReportTests
         Assert.True(html.IndexOf("Yellow") < html.IndexOf("Red"))
         Assert.Contains("<td>2</td><td>Red</td><td>1</td><td>2</td>", html)
         Assert.DoesNotContain("Average points", html)
-        report.ReportSummaryType = TTTeamPointsReport.SummaryType.Average
-        html = Run(report)
-        Assert.Contains("<tr><td>1</td><td>Red</td><td>1</td><td>2.00</td></tr>", html)
-        Assert.DoesNotContain("Total points", html)
-        report.ReportSummaryType = TTTeamPointsReport.SummaryType.TotalAndAverage
-        report.IncludeNonResponders = True
-        report.HighLightTopScores = True
-        report.ReportSortType = TTTeamPointsReport.SortType.TeamName
+        Using browser As New WebBrowser
+            Dim panel As BaseReportOptions = report.GetOptions(browser)
+            CType(panel.Controls("cboSummaryType"), ComboBox).SelectedIndex = 1
+            html = Run(report)
+            Assert.Contains("<tr><td>1</td><td>Red</td><td>1</td><td>2.00</td></tr>", html)
+            Assert.DoesNotContain("Total points", html)
+            CType(panel.Controls("cboSummaryType"), ComboBox).SelectedIndex = 2
+            CType(panel.Controls("cboSortType"), ComboBox).SelectedIndex = 1
+            CType(panel.Controls("chkTopScores"), CheckBox).Checked = True
+            CType(panel.Controls("chkNonResponders"), CheckBox).Checked = True
+        End Using
         html = Run(report)
         Assert.Contains("<tr><td>2</td><td>Red</td><td>1</td><td>2</td><td>2.00</td></tr>", html)
         Assert.Contains("<tr class='top'><td>1</td><td>Yellow</td><td>3</td><td>3</td><td>1.00</td></tr>", html)

@@ -89,7 +89,7 @@ Public Class RepositoryTests
     <InlineData("TTSession.dat")>
     <InlineData("TTSession.xml")>
     Public Sub RecoveryOffersTheLeftSessionSavesAndListsItThenDeletesTheFiles(recoveryFile As String)
-        Repository._repositoryConfig = New RepositoryConfig With {.Encryption = XorName}
+        Repository._repositoryConfig = New RepositoryConfig With {.Encryption = XorName, .SecondarySaveDirectory = _root}
         Directory.CreateDirectory(Repository.SessionDirectory)
         LorvoniaFileIO.SaveSessionFile(TTSession.Parse(_sessionXml), Nothing, Repository.ActiveSessionPath & recoveryFile, False)
         Assert.True(Recovery.HasRecoveryData)
@@ -113,6 +113,7 @@ Public Class RepositoryTests
         Assert.Equal({Path.GetFileNameWithoutExtension(saved), Repository.ActiveSessionPath, "Ann Lee"}, {recovered.Name, recovered.WorkingDirectory, recovered.ParticipantList.Participants("1A").DisplayName})
         Dim listed = New TP7Migrator With {.DocumentsDirectory = Repository.DefaultMasterDirectory}.ReadDiscoveredFiles(Repository.RepositoryDataDirectory & "discovered.dat", New XorEncryption)
         Assert.Equal(saved, listed.Single().Path)
+        Assert.True(File.Exists(Path.Combine(_root, Path.GetFileName(saved))))
     End Sub
 
     <Fact>
@@ -122,7 +123,6 @@ Public Class RepositoryTests
         Assert.Equal(DialogResult.OK, LorvoniaFileIO.SaveSessionFile(TTSession.Parse(_sessionXml), Nothing, file, False))
         Assert.DoesNotContain("TTSession", IO.File.ReadAllText(file))
         Assert.Equal(_sessionXml, LorvoniaFileIO.LoadSessionData(file).ToXml())
-        Assert.Null(LorvoniaFileIO.LoadSessionData(file, New NoEncryption))
     End Sub
 
     <Fact>
@@ -185,17 +185,17 @@ Public Class RepositoryTests
 
     <Fact>
     Public Sub RegionsComeFromTheConfigSourceAndTheChosenOneIsKept()
-        Dim source As String = Touch(Path.Combine(_root, "regions.json"), "[{""Key"":""eu"",""DisplayName"":""Europe"",""GatewayUrl"":""http://127.0.0.1:1"",""AccountServerUrl"":""http://127.0.0.1:2"",""IsBeta"":true}]")
+        Dim source As String = Touch(Path.Combine(_root, "regions.json"), "[{""Key"":""us""},{""Key"":""eu"",""DisplayName"":""Europe"",""GatewayUrl"":""g"",""AccountServerUrl"":""a"",""IsBeta"":true}]")
         Touch(TTConfig._configFile, "{""ConfigSourceUrl"":""" & New Uri(source).AbsoluteUri & """}")
-        Assert.False(TTConfig.HasConfig)
-        Dim entry As DictionaryEntry = TTConfig.LoadConfigList().Single()
+        Assert.False(TTConfig.HasConfig Or TTConfig.IsConfigUptodate)
+        Dim entry As DictionaryEntry = TTConfig.LoadConfigList().Last()
         Assert.Equal({"eu", "Europe"}, {entry.Key, entry.Value})
         TTConfig.SetConfig("eu")
         Assert.True(TTConfig.HasConfig And TTConfig.IsConfigUptodate And TTConfig.isBeta)
-        Assert.Equal({"Europe", "http://127.0.0.1:1", "http://127.0.0.1:2"}, {TTConfig.DisplayName, TTConfig.GatewayUrl, TTConfig.AccountServerUrl})
-        File.WriteAllText(source, "[{""Key"":""eu"",""DisplayName"":""EU"",""GatewayUrl"":""http://127.0.0.1:3""}]")
+        Assert.Equal({"Europe", "g", "a"}, {TTConfig.DisplayName, TTConfig.GatewayUrl, TTConfig.AccountServerUrl})
+        File.WriteAllText(source, "[{""Key"":""eu"",""DisplayName"":""EU"",""GatewayUrl"":""g2""}]")
         TTConfig.UpdateConfig()
-        Assert.Equal({"EU", "http://127.0.0.1:3"}, {TTConfig.DisplayName, TTConfig.GatewayUrl})
+        Assert.Equal({"EU", "g2"}, {TTConfig.DisplayName, TTConfig.GatewayUrl})
     End Sub
 
     ' ---- rules ----

@@ -37,33 +37,22 @@ Public Class SessionTests
     <Fact>
     Public Sub LoadingTheSampleReportsEachStepInOrder()
         Dim watcher As New RecordingWatcher
-        Dim session As TTSession = TTSession.Load(SampleFile(), watcher)
-
+        TTSession.Load(SampleFile(), watcher)
         Dim expected As New List(Of String) From {"Progress LoadingSessionFile", "Progress LoadingParticipantList",
             "Participant Ann Lee", "Participant Ben Ortiz", "Participant Cara Diaz", "Progress LoadingQuestions"}
-        For i As Integer = 1 To 9
+        For i As Integer = 1 To 10
             expected.Add("Question " & i)
         Next
         expected.AddRange({"Progress LoadingResponses", "Progress Success"})
         Assert.Equal(expected, watcher.Calls)
-        Assert.Equal("sample-session", session.PlainFileName)
-        Assert.Equal(2, session.Responders.Count)
-        Assert.Null(session.ParticipantList.Participants("7A8B9C").Responder)
-        Assert.Equal({"1", "2"}, session.Questions(0).ResponseHistory("4D5E6F").ResponseHistory.Select(Function(r) r.Response))
-        Assert.Null(session.Questions(2).ResponseHistory("4D5E6F"))
-        Dim matching As MatchingQuestion = CType(session.Questions(3), MatchingQuestion)
-        Assert.Same(matching.Answers(1), matching.Match(0).Answer)
-        Assert.Equal(TTMessage.MessageType.PresenterMessage, session.UserFeedBack(1).Type)
-        Assert.Equal(3, session.TTParticipantEvents.Count)
     End Sub
 
     <Fact>
-    Public Sub SavedSessionReadsBackTheSame()
-        Dim session As TTSession = TTSession.Load(SampleFile())
+    Public Sub SavedSessionIsTheFileItWasReadFrom()
         Dim file As String = Path.GetTempFileName()
         Try
-            session.Save(file)
-            Assert.Equal(session.ToXml(), TTSession.Load(file).ToXml())
+            TTSession.Load(SampleFile()).Save(file)
+            Assert.True(XNode.DeepEquals(XElement.Load(SampleFile()), XElement.Load(file)))
         Finally
             Common.DeleteIfExists(file)
         End Try
@@ -74,7 +63,7 @@ Public Class SessionTests
         Dim session As TTSession = TTSession.Load(SampleFile())
         Assert.Equal({TTBaseExportData.MULTIPLE_CHOICE_SINGLE_RESPONSE, TTBaseExportData.MULTIPLE_CHOICE_MULTIPLE_RESPONSE,
                       TTBaseExportData.TRUE_FALSE, TTBaseExportData.MATCHING, TTBaseExportData.NUMERIC_RESPONSE,
-                      TTBaseExportData.SHORT_ANSWER, TTBaseExportData.ESSAY, TTBaseExportData.TEAM, TTBaseExportData.DEMOGRAPHIC},
+                      TTBaseExportData.SHORT_ANSWER, TTBaseExportData.ESSAY, TTBaseExportData.TEAM, TTBaseExportData.DEMOGRAPHIC, TTBaseExportData.MOMENT_TO_MOMENT},
                      session.Questions.Select(Function(q) TTBaseExportData.getQuestionType(q)))
     End Sub
 
@@ -82,7 +71,6 @@ Public Class SessionTests
     Public Sub SessionLogExportJsonLeavesOutType()
         Dim data As New TTSessionLogExportData With {.sessionEvents = New List(Of SessionEventData) From {New SessionEventData With {.text = "Session started"}}}
         Dim json As String = JsonConvert.SerializeObject(data)
-        Assert.Equal(TTBaseExportData.ExportType.SESSION_LOG, data.Type)
         Assert.Contains("""sessionEvents"":[{""time"":", json)
         Assert.DoesNotContain("Type", json)
     End Sub

@@ -115,21 +115,13 @@ Public Class TTEvents
         Public Enum SessionEventType
             SessionStarted = 0
             SessionEnded = 1
-            ParticipantListLoaded = 2
         End Enum
 
         Public Property EventType As SessionEventType
         Public Property TimeStamp As Date
 
         Public Function GetDescription() As String
-            Select Case EventType
-                Case SessionEventType.SessionStarted
-                    Return "Session started"
-                Case SessionEventType.SessionEnded
-                    Return "Session ended"
-                Case Else
-                    Return "Participant list loaded"
-            End Select
+            Return If(EventType = SessionEventType.SessionEnded, "Session ended", "Session started")
         End Function
     End Class
 

@@ -130,6 +130,8 @@ Partial Public Class TTSession
                 q = New ShortAnswerQuestion
             Case "Essay"
                 q = New EssayQuestion
+            Case "M2M", "M2MLegacy"
+                q = New TTQuestion
             Case Else
                 Throw New ParseError(eTPSessionCode.UnknownQuestionType, e.@type)
         End Select

@@ -14,11 +14,11 @@ Public Module LorvoniaFileIO
 
     ''' <summary>
     ''' Nothing when the file holds no session; a .dat file is read with the repository's
-    ''' encryption unless another is given.
+    ''' encryption.
     ''' </summary>
-    Public Function LoadSessionData(fileName As String, Optional encryption As ILorvoniaEncryption = Nothing) As TTSession
+    Public Function LoadSessionData(fileName As String) As TTSession
         If Not IsDataFile(fileName) Then Return TTSession.Load(fileName)
-        Dim data As Byte() = DecryptData(FileUtilities.Instance.FileReadAllBytes(fileName), If(encryption, Repository.BuildDefaultEncryption()))
+        Dim data As Byte() = DecryptData(FileUtilities.Instance.FileReadAllBytes(fileName), Repository.BuildDefaultEncryption())
         Dim session As TTSession
         Using reader As New StreamReader(New MemoryStream(data))
             session = TTSession.Parse(reader.ReadToEnd())

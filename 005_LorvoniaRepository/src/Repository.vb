@@ -74,11 +74,7 @@ Public Module Repository
         Return "Session " & time.ToString("yyyy-MM-dd HH-mm")
     End Function
 
-    ''' <summary>
-    ''' Asks the program; with no handler the question is shown in a plain message box.
-    ''' </summary>
     Public Function RaiseDisplayMessage(text As String, style As MsgBoxStyle, title As String) As MsgBoxResult
-        If DisplayMessageEvent Is Nothing Then Return MsgBox(text, style, title)
         Dim result As MsgBoxResult = MsgBoxResult.Cancel
         RaiseEvent DisplayMessage(text, style, title, result)
         Return result
