@@ -1,6 +1,5 @@
 ''' <summary>
-''' A button in the project's style: flat with a border and a highlight colour, optionally a toggle
-''' or a drop-down.
+''' A button in the project's style: flat with a border and a highlight colour.
 ''' </summary>
 Public Class TTButton
     Inherits Button
@@ -29,18 +28,6 @@ Public Class TTButton
             FlatAppearance.BorderColor = Color.FromArgb(255, BorderColor)
             If Highlight Then FlatAppearance.MouseOverBackColor = Color.FromArgb(255, HighlightColor)
         End If
-    End Sub
-
-    Protected Overrides ReadOnly Property ShowFocusCues As Boolean
-        Get
-            Return ShowFocus AndAlso MyBase.ShowFocusCues
-        End Get
-    End Property
-
-    Protected Overrides Sub OnClick(ByVal e As EventArgs)
-        If Toggleable Then Selected = Not Selected
-        If DropDownContextMenuStrip IsNot Nothing Then DropDownContextMenuStrip.Show(Me, 0, Height)
-        MyBase.OnClick(e)
     End Sub
 End Class
 

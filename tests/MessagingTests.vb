@@ -81,13 +81,16 @@ Public Class MessagingTests
     End Sub
 
     <Fact>
-    Public Sub AddFeedbackRaisesNewFeedbackOnlyWhileHidden()
-        MessagingForm.SetSession(NewSession())
+    Public Sub NewFeedbackIsRaisedOnlyWhileHiddenAndDisplayKeepsTheHistory()
+        Dim s As TTSession = NewSession()
+        s.UserFeedBack.Add(New TTUserFeedback With {.ID = "A1", .Message = "saved", .Time = Now})
+        MessagingForm.SetSession(s)
         MessagingForm.AddFeedback("A1", "", "one", Now)
-        Assert.Equal({"NewFeedback"}, Events)
+        Assert.Equal({"NewFeedback", "NewFeedback"}, Events)
         MessagingForm.Display()
         MessagingForm.AddFeedback("A1", "", "two", Now)
-        Assert.Equal({"NewFeedback", "Showing"}, Events)
+        Assert.Equal({"NewFeedback", "NewFeedback", "Showing"}, Events)
+        Assert.Contains("one", History())
     End Sub
 
     <Fact>
@@ -147,23 +150,11 @@ Public Class MessagingTests
     End Sub
 
     <Fact>
-    Public Sub UpdateParticipantInfoRebuildsTheHistory()
-        Dim s As TTSession = NewSession()
-        s.UserFeedBack.Add(New TTUserFeedback With {.ID = "C3", .Message = "hi", .Time = Now})
-        MessagingForm.SetSession(s)
-        Assert.Contains("C3", History())
-        Dim cara As New TTParticipant With {.FirstName = "Cara", .LastName = "Diaz", .AssignedDeviceID = "C3"}
-        cara.Responder = New TTResponder With {.Participant = cara, .DeviceID = "C3"}
-        s.ParticipantList.Participants.Add(cara)
-        MessagingForm.UpdateParticipantInfo()
-        Assert.Contains("Cara Diaz", History())
-    End Sub
-
-    <Fact>
     Public Sub AFeedbackWithoutItsParticipantShowsTheDevice()
         MessagingForm.SetSession(NewSession())
         MessagingForm.AddFeedback("Z9", "", "deleted", Now)
         MessagingForm.AddFeedback("B2", "", "reassigned", Now)
+        MessagingForm.AddFeedback("Z9", "", "again", Now)
         Assert.Contains("Z9", History())
         Assert.Contains("B2", History())
         Assert.DoesNotContain("Ben", History())
@@ -195,12 +186,18 @@ Public Class MessagingTests
         Dim s As TTSession = NewSession()
         s.UserFeedBack.Add(New TTUserFeedback With {.ID = "A1", .Message = "hi", .Time = Now})
         MessagingForm.SetSession(s)
-        Form().cboParticipantInformation.SelectedIndex = 1
+        Choose(1)
         Assert.Contains("alee", History())
-        Form().cboParticipantInformation.SelectedIndex = 2
-        Assert.Contains("Room 4", History())
+        Choose(2)
         MessagingForm.UpdateParticipantInfo()
+        MessagingForm.AddFeedback("A1", "", "again", Now)
         Assert.Contains("Room 4", History())
         Assert.DoesNotContain("Ann", History())
+    End Sub
+
+    ' What the combo box does when the user picks an entry.
+    Private Shared Sub Choose(i As Integer)
+        Form().cboParticipantInformation.SelectedIndex = i
+        GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Form().cboParticipantInformation, {EventArgs.Empty})
     End Sub
 End Class

@@ -39,7 +39,7 @@ Friend Class frmMessaging
 
     ''' <summary>
     ''' Fills the participant information choices in the current language, keeping the choice;
-    ''' selecting it again rebuilds the history.
+    ''' the user choosing another rebuilds the history.
     ''' </summary>
     Friend Sub InitializeParticipantInfo()
         Dim i As Integer = Math.Max(cboParticipantInformation.SelectedIndex, 0)
@@ -48,8 +48,8 @@ Friend Class frmMessaging
         cboParticipantInformation.SelectedIndex = i
     End Sub
 
-    Private Sub cboParticipantInformation_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboParticipantInformation.SelectedIndexChanged
-        If _Session IsNot Nothing AndAlso cboParticipantInformation.SelectedIndex >= 0 Then GetFeedbackFromSession()
+    Private Sub cboParticipantInformation_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cboParticipantInformation.SelectionChangeCommitted
+        If _Session IsNot Nothing Then GetFeedbackFromSession()
     End Sub
 
     ''' <summary>
@@ -74,6 +74,10 @@ Friend Class frmMessaging
             RaiseSendDeviceMessage(r.DeviceID, txtMessage.Text)
         End If
         txtMessage.Clear()
+    End Sub
+
+    Private Sub frmMessaging_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+        RaiseMessagesViewedEvent()
     End Sub
 
     ''' <summary>
