@@ -11,14 +11,11 @@ Namespace CefSharp
     Public Enum LogSeverity
         Verbose
         Info
-        Warning
         [Error]
     End Enum
 
     <Flags>
     Public Enum CefEventFlags
-        None = 0
-        ShiftDown = 1
         ControlDown = 2
         AltDown = 4
     End Enum
@@ -62,10 +59,8 @@ Namespace CefSharp
         Sub Done()
     End Interface
 
-    ' What a handler gets of the browser: Address, Load(url).
+    ' The browser as its handlers get it.
     Public Interface IWebBrowser
-        ReadOnly Property Address As String
-        Sub Load(url As String)
     End Interface
 
     ' GetBrowser() of the control: StopLoad() drops the page being requested, with no further events.
@@ -83,7 +78,6 @@ Namespace CefSharp
 
     Public Interface IAuthCallback
         Sub [Continue](username As String, password As String)
-        Sub Cancel()
     End Interface
 
     ' OnPreKeyEvent(browserControl, windowsKeyCode, modifiers): each key pressed in the page, on the UI
@@ -98,7 +92,6 @@ Namespace CefSharp
     End Interface
 
     Public Interface IMenuModel
-        ReadOnly Property Count As Integer
         Function Clear() As Boolean
     End Interface
 
@@ -163,12 +156,12 @@ Namespace CefSharp.WinForms
         Public Property KeyboardHandler As IKeyboardHandler
         Public Property MenuHandler As IContextMenuHandler
         Public Property LifeSpanHandler As ILifeSpanHandler
-        Public ReadOnly Property Address As String Implements IWebBrowser.Address
+        Public ReadOnly Property Address As String
 
         Private _generation As Integer
         Private _request As WebRequest
         Private ReadOnly _ui As SynchronizationContext = SynchronizationContext.Current
-        Private ReadOnly _text As New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill, .ContextMenuStrip = New ContextMenuStrip}
+        Private ReadOnly _text As New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill, .ContextMenu = Nothing, .ContextMenuStrip = New ContextMenuStrip}
         Private ReadOnly _controls As New FlowLayoutPanel With {.Dock = DockStyle.Top, .AutoSize = True}
 
         ''' <summary>The first load starts when the code that creates the browser has run to its end.</summary>
@@ -185,7 +178,7 @@ Namespace CefSharp.WinForms
             Return Me
         End Function
 
-        Public Sub Load(url As String) Implements IWebBrowser.Load
+        Public Sub Load(url As String)
             Dim gen = Interlocked.Increment(_generation)
             _Address = url
             Call New Thread(Sub() Run(gen, url)) With {.IsBackground = True}.Start()
@@ -306,14 +299,8 @@ Namespace CefSharp.WinForms
             MenuClear()
             _text.ContextMenuStrip.Items.Add("Reload", Nothing, Sub() Load(Address))
             MenuHandler?.OnBeforeContextMenu(Me, Me)
-            e.Cancel = MenuCount = 0
+            e.Cancel = _text.ContextMenuStrip.Items.Count = 0
         End Sub
-
-        Private ReadOnly Property MenuCount As Integer Implements IMenuModel.Count
-            Get
-                Return _text.ContextMenuStrip.Items.Count
-            End Get
-        End Property
 
         Private Function MenuClear() As Boolean Implements IMenuModel.Clear
             _text.ContextMenuStrip.Items.Clear()
@@ -325,9 +312,6 @@ Namespace CefSharp.WinForms
             Public Value As String
             Public Sub [Continue](username As String, password As String) Implements IAuthCallback.Continue
                 Value = "Basic " & Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(username & ":" & password))
-            End Sub
-            Public Sub Cancel() Implements IAuthCallback.Cancel
-                Value = Nothing
             End Sub
         End Class
     End Class

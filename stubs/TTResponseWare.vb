@@ -6,10 +6,10 @@ Imports System.Net
 Namespace Turning.TTResponseWare
 
     Public Class ResponseWareServer
-        Public Shared ReadOnly Property Credentials As ICredentials
+        Private Shared _credentials As ICredentials
 
         Public Shared Sub SetCredentials(credentials As ICredentials)
-            _Credentials = credentials
+            _credentials = credentials
         End Sub
     End Class
 

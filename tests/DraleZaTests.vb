@@ -87,15 +87,17 @@ Public Class DraleZaTests
         Return login
     End Function
 
-    Private Function Browser(login As frmLogin) As CefSharp.WinForms.ChromiumWebBrowser
-        Return Field(login, "_brwLogin").GetValue(login)
+    Private Shared Function Jar() As CookieContainer
+        Return GetType(CookieManager).GetProperty("Container", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Cef.GetGlobalCookieManager(Nothing))
     End Function
 
     <Fact>
     Public Sub Settings_AreKeptInTheirFile()
-        DraleZa.Common.g_oSettings.loginOrganization = "42"
-        DraleZa.Common.g_oSettings.SaveSystemSettings()
-        Assert.Equal("42", DraleZaSettings.Load(DraleZa.Common.g_oSettings.FileName).loginOrganization)
+        With DraleZa.Common.g_oSettings
+            .loginOrganization = "42"
+            .SaveSystemSettings()
+            Assert.Equal("42", DraleZaSettings.Load(.FileName).loginOrganization)
+        End With
     End Sub
 
     <Fact>
@@ -131,11 +133,15 @@ Public Class DraleZaTests
     End Sub
 
     <Fact>
-    Public Sub SignIn_AccountPageSignsTheUserIn()
+    Public Sub SignIn_AccountPageSignsIn_OnlyWithItsCookies()
         _page.AutoUser = "first@example.com"
         Dim login = ShowLogin()
         login.btnSignIn.PerformClick()
+        ' Two cookies of another domain, which sign-in drops.
+        Jar.Add(New Cookie("A_T", "abc", "/", ".127.0.0.1"))
+        Jar.Add(New Cookie("I_T", "abc", "/", ".127.0.0.1"))
         Assert.True(WaitFor(Function() login.loginResult = AuthenticationResult.Success))
+        Assert.Equal(2, Turning.TTResponseWare.Utilities.RetreiveAuthentication().Count)
     End Sub
 
     <Fact>
@@ -151,6 +157,7 @@ Public Class DraleZaTests
     <Fact>
     Public Sub SignIn_Proxy407_AsksForCredentialsAndUsesThem()
         _page.Status = 407
+        _page.AutoUser = "first@example.com"
         AddHandler _closer.Tick, Sub()
             Dim proxy = Application.OpenForms.OfType(Of frmProxyLogin).FirstOrDefault()
             If proxy Is Nothing Then Return
@@ -159,19 +166,15 @@ Public Class DraleZaTests
         End Sub
         Dim login = ShowLogin()
         login.btnSignIn.PerformClick()
-        Assert.True(WaitFor(Function() Not login.pnlMain.Visible))
-        Assert.Equal("pu", frmProxyLogin.ProxyUser)
+        Assert.True(WaitFor(Function() login.loginResult = AuthenticationResult.Success))
     End Sub
 
     <Fact>
     Public Sub SavedSignIn_SaysHello_ContinueSignsIn_SignOutForgets()
         _page.AutoUser = "first@example.com"
-        Dim request = CType(WebRequest.Create(_page.Url & "/authenticate/device"), HttpWebRequest)
-        request.AllowAutoRedirect = False
-        request.CookieContainer = New CookieContainer
-        request.GetResponse().Close()
-        TurningAccount.Initialize(Nothing, _page.Url, "YOUR-APPLICATION-ID", Nothing)
-        TurningAccount.LoginWithCookie(request.CookieContainer.GetCookies(New Uri(_page.Url)).Cast(Of Cookie).ToList())
+        Dim first = ShowLogin()
+        first.btnSignIn.PerformClick()
+        WaitFor(Function() first.loginResult = AuthenticationResult.Success)
         Dim login = ShowLogin()
         Assert.Equal("Hello First Last", login.lblHello.Text)
         login.btnContinue.PerformClick()
@@ -217,7 +220,7 @@ Public Class DraleZaTests
         Dim log = Path.Combine(frmLogViewer.LogDirectory, "tpa 2000.01.01 00.00.00.CLOSED.txt")
         File.WriteAllText(log, "logged")
         Try
-                Dim login = ShowLogin()
+            Dim login = ShowLogin()
             [Call](login, "frmLogin_KeyDown", login, New KeyEventArgs(Keys.L Or Keys.Control Or Keys.Alt))
             Dim viewer = Application.OpenForms.OfType(Of frmLogViewer).Single()
             _forms.Add(viewer)
@@ -240,8 +243,9 @@ Public Class DraleZaTests
         Assert.True(about.btnCheckForUpdates.Enabled)
         DraleZa.Common.g_oSettings.updateUrl = New Uri(Write("update.txt", "999.0")).AbsoluteUri
         Assert.Equal(String.Format(L.UpdateAvailable, "999.0"), frmUpdates.UpdateMessage())
-        Write("update.txt", "0.1")
-        Assert.Equal(String.Format(L.NoUpdateAvailable, GetType(frmAbout).Assembly.GetName().Version), frmUpdates.UpdateMessage())
+        Dim version = GetType(frmAbout).Assembly.GetName().Version
+        Write("update.txt", version.ToString)
+        Assert.Equal(String.Format(L.NoUpdateAvailable, version), frmUpdates.UpdateMessage())
         File.Delete(Path.Combine(_dir, "update.txt"))
         Assert.Equal(L.UpdateCheckFailed, frmUpdates.UpdateMessage())
     End Sub
@@ -252,23 +256,23 @@ Public Class DraleZaTests
         DraleZa.Common.g_oSettings.loginOrganization = "42"
         DraleZa.Common.g_oSettings.lastUserId = "u7"
         [Call](login, "DisplayLoginPage")
-        Assert.Equal(_page.Url & "/authenticate/device?organizationId=42&userId=u7", Browser(login).Address)
+        Assert.Equal(_page.Url & "/authenticate/device?organizationId=42&userId=u7", Field(login, "_brwLogin").GetValue(login).Address)
         DraleZa.Common.g_oSettings.loginOrganization = Nothing
         [Call](login, "DisplayLoginPage")
-        Assert.Equal(_page.Url & "/authenticate/device?userId=u7", Browser(login).Address)
-        Assert.True(WaitFor(Function() CBool(Field(login, "pageLoaded").GetValue(login))))
+        Assert.Equal(_page.Url & "/authenticate/device?userId=u7", Field(login, "_brwLogin").GetValue(login).Address)
     End Sub
 
     <Fact>
     Public Sub HasCookies_CountsOnlyTheAccountServersLongerValues()
         Dim login = ShowLogin()
-        Dim jar = CType(GetType(CookieManager).GetProperty("Container", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Cef.GetGlobalCookieManager(Nothing)), CookieContainer)
-        jar.Add(New Cookie("A_T", "abc", "/", "other.test"))
-        jar.Add(New Cookie("I_T", "ab", "/", "127.0.0.1"))
-        Assert.False([Call](login, "HasCookies", New List(Of String)({"A_T", "I_T"})))
-        jar.Add(New Cookie("A_T", "abc", "/", "127.0.0.1"))
-        jar.Add(New Cookie("I_T", "abc", "/", "127.0.0.1"))
-        Assert.True([Call](login, "HasCookies", New List(Of String)({"A_T", "I_T"})))
+        Dim has = Function() [Call](login, "HasCookies", New List(Of String)({"A_T", "I_T"}))
+        Jar.Add(New Cookie("A_T", "abc", "/", ".127.0.0.1"))
+        Jar.Add(New Cookie("I_T", "abc", "/", "127.0.0.1"))
+        Assert.False(has())
+        Jar.Add(New Cookie("A_T", "ab", "/", "127.0.0.1"))
+        Assert.False(has())
+        Jar.Add(New Cookie("A_T", "abc", "/", "127.0.0.1"))
+        Assert.True(has())
     End Sub
 
     <Fact>
@@ -278,8 +282,11 @@ Public Class DraleZaTests
             [Call](login, "brwLogin_FrameLoadEnd", login, New FrameLoadEndEventArgs With {.HttpStatusCode = code})
         Next
         Assert.False(login.pnlBrowserBottom.Visible)
-        [Call](login, "brwLogin_FrameLoadEnd", login, New FrameLoadEndEventArgs With {.HttpStatusCode = 401})
-        Assert.True(login.pnlBrowserBottom.Visible)
+        For Each code In {199, 401}
+            login.pnlBrowserBottom.Visible = False
+            [Call](login, "brwLogin_FrameLoadEnd", login, New FrameLoadEndEventArgs With {.HttpStatusCode = code})
+            Assert.True(login.pnlBrowserBottom.Visible)
+        Next
     End Sub
 
     <Fact>

@@ -31,10 +31,8 @@ Public Class myRequestHandler
 
     Public Event ProxyAuthentication(realm As String, ByRef result As Boolean)
     Public Event Redirect(location As String)
-    Private ReadOnly _lang As String
 
     Public Sub New(lang As String)
-        _lang = lang
     End Sub
 
     Public Sub OnResourceRedirect(browserControl As IWebBrowser, oldUrl As String, newUrl As String) Implements IRequestHandler.OnResourceRedirect
