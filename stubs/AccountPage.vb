@@ -24,7 +24,8 @@ Namespace TurningAccountLib
             _usersFile = usersFile
             _filesFolder = filesFolder
             Url = "http://127.0.0.1:" & port
-            _listener.Prefixes.Add(Url & "/")
+            ' Any host name, so that it also answers as the proxy in front of a named address.
+            _listener.Prefixes.Add("http://*:" & port & "/")
             _listener.Start()
             Call New Thread(AddressOf Listen) With {.IsBackground = True}.Start()
         End Sub

@@ -28,7 +28,7 @@ Public Class DraleZaTests
         listener.Start()
         Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
-        _page = New AccountPage(port, Write("users.json", USERS))
+        _page = New AccountPage(port, Write("users.json", USERS), _dir)
         ConfigFile.SetValue(Nothing, Path.Combine(_dir, "region.config"))
         Write("region.config", "{""Region"":{""Key"":""t"",""DisplayName"":""Test"",""AccountServerUrl"":""" & _page.Url & """},""Updated"":""" & Now.ToString("s") & """}")
         DraleZa.Common.g_oSettings = DraleZaSettings.Load(Path.Combine(_dir, "settings.xml"))
@@ -154,19 +154,41 @@ Public Class DraleZaTests
         Assert.True(login.pnlOfflineLogin.Visible)
     End Sub
 
-    <Fact>
-    Public Sub SignIn_Proxy407_AsksForCredentialsAndUsesThem()
+    ' The page answers 407 until a request carries proxy credentials; the dialog is given some
+    ' twice, then cancelled.
+    Private Sub AnswerProxyDialogs()
         _page.Status = 407
-        _page.AutoUser = "first@example.com"
+        Dim asked = 0
         AddHandler _closer.Tick, Sub()
             Dim proxy = Application.OpenForms.OfType(Of frmProxyLogin).FirstOrDefault()
             If proxy Is Nothing Then Return
+            asked += 1
             proxy.txtUser.Text = "pu"
-            proxy.DialogResult = DialogResult.OK
+            proxy.DialogResult = If(asked > 2, DialogResult.Cancel, DialogResult.OK)
         End Sub
+    End Sub
+
+    <Fact>
+    Public Sub SignIn_Proxy407_AsksForCredentialsAndUsesThem()
+        AnswerProxyDialogs()
+        _page.AutoUser = "first@example.com"
         Dim login = ShowLogin()
         login.btnSignIn.PerformClick()
         Assert.True(WaitFor(Function() login.loginResult = AuthenticationResult.Success))
+    End Sub
+
+    <Fact>
+    Public Sub RegionSource_Proxy407_AsksForCredentialsAndUsesThem()
+        AnswerProxyDialogs()
+        Write("regions.json", "[{""Key"":""t"",""DisplayName"":""Test""}]")
+        Write("region.config", "{""ConfigSourceUrl"":""http://regions.test/regions.json""}")
+        Dim direct = WebRequest.DefaultWebProxy
+        WebRequest.DefaultWebProxy = New WebProxy(_page.Url)
+        Try
+            Assert.Equal(1, ShowLogin().cboRegion.Items.Count)
+        Finally
+            WebRequest.DefaultWebProxy = direct
+        End Try
     End Sub
 
     <Fact>
