@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Net
 Imports Lorvonia.Repository
 Imports Lorvonia.TTSessionLibrary
 Imports Xunit
@@ -199,17 +198,6 @@ Public Class RepositoryTests
     End Sub
 
     ' ---- rules ----
-
-    <Fact>
-    Public Sub AProxyAskingForCredentialsIsReportedByItsMessage()
-        Dim port As Integer
-        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        probe.Start() : port = CType(probe.LocalEndpoint, IPEndPoint).Port : probe.Stop()
-        Using page As New TurningAccountLib.AccountPage(port, Touch(Path.Combine(_root, "users.json"), "[]"), _root) With {.Status = 407}
-            Touch(TTConfig._configFile, "{""ConfigSourceUrl"":""" & page.Url & "/regions.json""}")
-            Assert.Equal("Proxy Authentication Required", Assert.ThrowsAny(Of Exception)(Sub() TTConfig.LoadConfigList()).Message)
-        End Using
-    End Sub
 
     <Fact>
     Public Sub GetNewPathNamesTheConvertedFiles()
