@@ -1,4 +1,4 @@
-' Stand-in for the vendor's ResponseWare client library (Turning.TTResponseWare), which can't be had
+' Stand-in for the vendor's web response client library (Turning.TTResponseWare), which can't be had
 ' here: the credentials of its server requests, and the saved sign-in cookies.
 Imports System.IO
 Imports System.Net
