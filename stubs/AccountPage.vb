@@ -71,7 +71,7 @@ Namespace TurningAccountLib
                 ElseIf path = "/authenticate/token" Then
                     Dim user As JObject = Nothing
                     If _sessions.TryGetValue(req.Cookies("A_T")?.Value & "|" & req.Cookies("I_T")?.Value, user) Then
-                        body = New JObject(New JProperty("firstName", user("firstName")), New JProperty("lastName", user("lastName"))).ToString()
+                        body = New JObject(New JProperty("firstName", user("firstName")), New JProperty("lastName", user("lastName")), New JProperty("email", user("email"))).ToString()
                     Else
                         code = 401
                     End If

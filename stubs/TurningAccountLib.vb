@@ -25,6 +25,8 @@ Namespace TurningAccountLib
         Friend Shared AppId As String
         Public Shared ReadOnly Property FirstName As String
         Public Shared ReadOnly Property LastName As String
+        ''' <summary>The signed-in user's email, which names the user.</summary>
+        Public Shared ReadOnly Property Email As String
 
         Public Shared Sub Initialize(gateway As String, accountServer As String, appId As String, storePath As String)
             _accountServer = accountServer
@@ -63,6 +65,7 @@ Namespace TurningAccountLib
         Private Shared Sub SetUser(user As JObject)
             _FirstName = CStr(user("firstName"))
             _LastName = CStr(user("lastName"))
+            _Email = CStr(user("email"))
         End Sub
 
         ''' <summary>The user of users (the users file) with this email and SHA-256 password hash.</summary>

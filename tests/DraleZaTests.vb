@@ -100,16 +100,25 @@ Public Class DraleZaTests
         End With
     End Sub
 
+    ' A signed-in user's repository is a folder of its own; the first run ends with the Sessions folder.
     <Fact>
-    Public Sub Start_WaitsForTheSignInWindow()
+    Public Sub Start_WaitsForTheSignInWindow_ThenOpensTheUsersRepository()
+        _page.AutoUser = "first@example.com"
+        Dim started = False
         AddHandler _closer.Tick, Sub()
             Dim login = Application.OpenForms.OfType(Of frmLogin).FirstOrDefault()
-            If login Is Nothing Then Return
+            If login Is Nothing OrElse started Then Return
+            started = True
             [Call](login, "frmLogin_Activated", login, EventArgs.Empty)
-            login.btnGuestMode.PerformClick()
+            login.btnSignIn.PerformClick()
         End Sub
         Assert.True(StartUp.SignIn())
-        Assert.IsType(Of GuestUserAccount)(frmLogin.UserAccount)
+        Dim documents = Repository._masterDirectory
+        Repository._masterDirectory = Path.Combine(_dir, "docs") & Path.DirectorySeparatorChar
+        StartUp.OpenRepository()
+        Assert.EndsWith(Path.DirectorySeparatorChar & "first@example.com" & Path.DirectorySeparatorChar, Repository.RepositoryDataDirectory)
+        Assert.False(RepositoryMigration.IsFirstRun(RepositoryMigration.DetectCurrentRepository()))
+        Repository._masterDirectory = documents
     End Sub
 
     <Fact>

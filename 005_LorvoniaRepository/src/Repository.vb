@@ -151,6 +151,19 @@ Public Class GuestUserAccount
 End Class
 
 ''' <summary>
+''' The account of a user whom the sign-in service signed in; its data is kept under the user's name.
+''' </summary>
+Public Class SignedInUserAccount
+    Implements IUserAccount
+
+    Public ReadOnly Property RepositoryDirectoryName As String Implements IUserAccount.RepositoryDirectoryName
+
+    Public Sub New(userName As String)
+        RepositoryDirectoryName = userName
+    End Sub
+End Class
+
+''' <summary>
 ''' The account of a receiver that holds a licence; its data is kept under the receiver's name.
 ''' </summary>
 Public Class ReceiverUserAccount

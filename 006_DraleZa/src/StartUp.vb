@@ -14,13 +14,8 @@ Module StartUp
         AddHandler Repository.DisplayMessage, AddressOf DisplayMessage
 
         If SignIn() Then
-            Repository.UserAccount = frmLogin.UserAccount
             Try
-                Dim current As Migrator = RepositoryMigration.DetectCurrentRepository()
-                If RepositoryMigration.IsFirstRun(current) Then
-                    RepositoryMigration.DetectOldRepository()?.CopyTo(current)
-                End If
-                Recovery.CheckForRecoveryData()
+                OpenRepository()
                 Application.Run(New frmAbout)
             Catch ex As RepositoryMigration.MigrationAbortException
                 ' Abort in the migration's message ends the program.
@@ -46,6 +41,21 @@ Module StartUp
         login.Dispose()
         Return login.loginResult = AuthenticationResult.Success OrElse login.loginResult = AuthenticationResult.LocalSuccess
     End Function
+
+    ''' <summary>
+    ''' Hands the repository the sign-in's account (a signed-in user's own, named by the sign-in
+    ''' service), migrates an older repository at the first run and ends that run by creating the
+    ''' Sessions folder, then offers a session left unsaved.
+    ''' </summary>
+    Friend Sub OpenRepository()
+        Repository.UserAccount = If(frmLogin.UserAccount, New SignedInUserAccount(TurningAccountLib.TurningAccount.Email))
+        Dim current As Migrator = RepositoryMigration.DetectCurrentRepository()
+        If RepositoryMigration.IsFirstRun(current) Then
+            RepositoryMigration.DetectOldRepository()?.CopyTo(current)
+            FileUtilities.Instance.CreateDirectory(current.DocumentsDirectory & "Sessions")
+        End If
+        Recovery.CheckForRecoveryData()
+    End Sub
 
     Private Sub DisplayMessage(text As String, style As MsgBoxStyle, title As String, ByRef result As MsgBoxResult)
         result = TTUI.TTMsgBox.ShowForm(text, style, title)
