@@ -173,7 +173,10 @@ Public Class MessagingTests
 
     <Fact>
     Public Sub APresenterMessageNamesItsRecipient()
-        MessagingForm.SetSession(NewSession())
+        Dim s As TTSession = NewSession()
+        ' Someone without a device, whom a message to all must not name.
+        s.ParticipantList.Participants.Add(New TTParticipant With {.FirstName = "Cy"})
+        MessagingForm.SetSession(s)
         MessagingForm.AddFeedback("", "A1", "for Ann", Now)
         MessagingForm.AddFeedback("", "", "for all", Now)
         Dim lines() As String = Entries()

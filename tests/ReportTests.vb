@@ -148,6 +148,10 @@ Public Class ReportTests
             responders.SelectedIndex = 2
             Assert.Same(report.Session.BaseSession.Responders(1), g_oSettings.ResponderFilter)
             Assert.Equal(2, runs)
+            ' With neither participant nor response events shown, in either order, the list is off.
+            CType(panel.Controls("chkParticipants"), CheckBox).Checked = False
+            CType(panel.Controls("chkResponseEvents"), CheckBox).Checked = False
+            Assert.False(responders.Enabled)
         End Using
     End Sub
 

@@ -102,6 +102,7 @@ Public Class SessionLogOptions : Inherits BaseReportOptions
 
     Private Sub chkResponseEvents_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkResponseEvents.CheckedChanged
         g_oSettings.ShowResponseEvents = chkResponseEvents.Checked
+        CheckResponderFilter()
         If (Not _isLoading) Then _report.InitiateReport(_browser.DocumentText, True, False)
     End Sub
 

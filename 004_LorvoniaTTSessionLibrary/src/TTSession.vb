@@ -73,7 +73,7 @@ Public Class TTParticipants
 
     Default Public Overloads ReadOnly Property Item(ByVal deviceId As String) As TTParticipant
         Get
-            Return Find(Function(p) p.AssignedDeviceID = deviceId)
+            Return Find(Function(p) String.Equals(p.AssignedDeviceID, deviceId))
         End Get
     End Property
 End Class
