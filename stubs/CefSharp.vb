@@ -24,12 +24,18 @@ Namespace CefSharp
         Private Shared _settings As WinForms.CefSettings
         Private Shared ReadOnly _cookies As New CookieManager
 
-        ''' <summary>Only the first call counts; later ones return False.</summary>
+        ''' <summary>Once per process, as the engine allows; a second call throws.</summary>
         Public Shared Function Initialize(settings As WinForms.CefSettings) As Boolean
-            If _settings IsNot Nothing Then Return False
+            If IsInitialized Then Throw New Exception("CEF can only be initialized once per process.")
             _settings = settings
             Return True
         End Function
+
+        Public Shared ReadOnly Property IsInitialized As Boolean
+            Get
+                Return _settings IsNot Nothing
+            End Get
+        End Property
 
         Public Shared Function GetGlobalCookieManager(callback As Object) As CookieManager
             Return _cookies

@@ -89,6 +89,7 @@ Public Class AddinTests
             app.SelectSlide(slides(5))
             Assert.True(panel.Visible)
             Assert.Equal(New Object() {"Year", "Second", True}, {group.Text, value.Text, slice.Checked})
+            Assert.Equal({"First", "Second", "Third"}, value.Items.Cast(Of String))
             ' Service groups first, short lines skipped; then the deck's, cut, the first of a name winning.
             Assert.Equal({"Age", "Campus", "Year", "Which faculty do you study in ..."}, group.Items.Cast(Of String))
             ' The repeated GUID is replaced and saved; the slide still reads back whole.

@@ -34,7 +34,6 @@ Public Class DraleZaTests
         DraleZa.Common.g_oSettings = DraleZaSettings.Load(Path.Combine(_dir, "settings.xml"))
         ResponseDevices.ReadDevices()
         frmLogin.UserAccount = Nothing
-        frmLogin.AutoSignIn = False
         Turning.TTResponseWare.Utilities.ClearAuthentication()
         Cef.GetGlobalCookieManager(Nothing).DeleteCookies()
     End Sub
@@ -213,6 +212,17 @@ Public Class DraleZaTests
         [Call](login, "lnkSignOut_Click", login, EventArgs.Empty)
         Assert.Null(Turning.TTResponseWare.Utilities.RetreiveAuthentication())
         Assert.True(login.pnlLanding.Visible)
+        ' A later window that signs in through the page reads its cookies again: tokens that the
+        ' page did not issue fail, and signing in again then succeeds.
+        _page.AutoUser = Nothing
+        Dim again = ShowLogin()
+        again.btnSignIn.PerformClick()
+        Jar.Add(New Cookie("A_T", "abc", "/", "127.0.0.1"))
+        Jar.Add(New Cookie("I_T", "abc", "/", "127.0.0.1"))
+        Assert.True(WaitFor(Function() again.loginResult = AuthenticationResult.InvalidCredentials))
+        _page.AutoUser = "first@example.com"
+        [Call](again, "DisplayLoginPage")
+        Assert.True(WaitFor(Function() again.loginResult = AuthenticationResult.Success))
     End Sub
 
     <Fact>

@@ -23,14 +23,14 @@ Friend Class TTSpecialSlideSettings
             ' Must be set before the combo texts below, because their TextChanged handlers write
             ' to this slide.
             m_oResultSlide = CType(oTPSlide, TPMultiChoiceResultSlide)
+            ' Runs before the texts are restored, so the group handler fills the values from this
+            ' deck's groups and keeps the saved value when it is one of them.
+            PopulateDemographicGroups()
 
             cboDemographic.Text = m_oResultSlide.Demographic
             cboDemographicGroup.Text = m_oResultSlide.DemographicGroup
             chkDemographic.Checked = m_oResultSlide.UseDemographic
             pnlDemographic.Visible = m_oResultSlide.UseDemographic
-            ' Runs after the texts are restored, so the saved group and value are kept even when
-            ' the list is rebuilt.
-            PopulateDemographicGroups()
 
         Else
             Me.Visible = False

@@ -41,7 +41,7 @@ Public MustInherit Class TTBaseCourseReport
             AddFooter()
             html = _htmlString?.ToString()
             _htmlString = New StringBuilder()
-        Catch ex As Exception
+        Catch ex As OutOfMemoryException
             _htmlString = New StringBuilder()
             html = ""
             TTUI.TTMsgBox.ShowForm(DisplayString(My.Resources.Localization.InsufficientMemory, My.Application.Info.ProductName), MsgBoxStyle.OkOnly, "", Nothing, "OK")

@@ -54,7 +54,7 @@ Public MustInherit Class TTBaseReport
             html = _htmlString?.ToString()
             _htmlString = New StringBuilder()
             If exportOnly Then ExportAsHtml(html)
-        Catch ex As Exception
+        Catch ex As OutOfMemoryException
             _htmlString = New StringBuilder()
             html = ""
             TTUI.TTMsgBox.ShowForm(DisplayString(My.Resources.Localization.InsufficientMemory, My.Application.Info.ProductName), MsgBoxStyle.OkOnly, "", Nothing, "OK")

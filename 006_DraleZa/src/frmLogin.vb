@@ -40,9 +40,9 @@ Friend Class frmLogin
     Private WithEvents brwLogin As ChromiumWebBrowser
     Private WithEvents channelmanager As Turning.TTResponseSources.TTChannelManager
     ''' <summary>
-    ''' Shared, so once set it stays set for later instances of the form.
+    ''' Set by Continue on this form only; a later sign-in window reads the browser's cookies again.
     ''' </summary>
-    Public Shared Property AutoSignIn As Boolean = False
+    Public Property AutoSignIn As Boolean = False
     Private _isFormBeingDragged As Boolean = False
     Private _mouseDownX, _mouseDownY As Integer
 
@@ -104,8 +104,8 @@ Friend Class frmLogin
         settings.CachePath = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DraleZa8")
 
         ' Must run before any ChromiumWebBrowser is created. CefSharp allows Cef.Initialize only
-        ' once per process.
-        CefSharp.Cef.Initialize(settings)
+        ' once per process, so a later sign-in window uses the engine the first one started.
+        If Not CefSharp.Cef.IsInitialized Then CefSharp.Cef.Initialize(settings)
 
 
     End Sub
@@ -403,12 +403,13 @@ Friend Class frmLogin
         Login()
     End Sub
 
-    Private Sub Login()
-        ' Static in an instance method lives as long as this form. pending is never cleared here,
-        ' so Login starts the worker at most once per form. The proxy retry in RunWorkerCompleted
-        ' calls RunWorkerAsync directly instead.
-        Static pending As Boolean = False
+    ''' <summary>
+    ''' Set while a sign-in runs; cleared when the worker completes, so a failed sign-in can be
+    ''' tried again. The proxy retry in RunWorkerCompleted calls RunWorkerAsync directly instead.
+    ''' </summary>
+    Private pending As Boolean = False
 
+    Private Sub Login()
         If Not LoginWorker.IsBusy AndAlso Not pending Then
             pending = True
             ' Set the View layer Cursor to use the WaitCursor.  
@@ -560,6 +561,7 @@ Friend Class frmLogin
         ' loginResult is also assigned on failure, so a caller sees the failing result, not an
         ' earlier value.
         loginResult = _loginResult
+        pending = False
         Cursor = Cursors.Default
     End Sub
 
@@ -739,6 +741,10 @@ Friend Class frmLogin
             ControlPaint.DrawFocusRectangle(e.Graphics, focusrect, Color.White, Color.Transparent)
 
         End If
+        stringF.Dispose()
+        newPen.Dispose()
+        ' The hover brush is the shared brand brush, which stays.
+        If newBrush IsNot Branding.InfoBrush Then newBrush.Dispose()
     End Sub
 
     Private Sub btnContinue_Paint(sender As Object, e As PaintEventArgs) Handles btnContinue.Paint
