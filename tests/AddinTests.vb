@@ -6,7 +6,7 @@ Imports Xunit
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 
 ''' <summary>
-''' The PowerPoint add-in (001): the results-slide options panel and the log. TTLog is one log for
+''' The PowerPoint add-in (PPTAddin): the results-slide options panel and the log. TTLog is one log for
 ''' the whole process, so these run one at a time in the "TTLog" collection.
 ''' </summary>
 <Collection("TTLog")>
