@@ -1,6 +1,5 @@
 Option Strict On
 
-'[Enums]
 Public Enum eQuestionType
     Unknown = 0
     SingleResponse = 1

@@ -69,7 +69,7 @@ Public MustInherit Class TTBaseExportData
     Protected _Type As String
 
     'Need this to help the JSON serialization work better with JavaScript
-    Public Function SouldSerializeType() As Boolean
+    Public Function ShouldSerializeType() As Boolean
         Return False
     End Function
 
@@ -134,7 +134,7 @@ Public MustInherit Class TTBaseExportData
 
                 questionTypeCode = MATCHING
             ' Both of these values map to the same code.
-            Case eQuestionType.M2M, CType(1000, eQuestionType)
+            Case eQuestionType.M2M, eQuestionType.M2MLegacy
                 questionTypeCode = MOMENT_TO_MOMENT
         End Select
         Return questionTypeCode
