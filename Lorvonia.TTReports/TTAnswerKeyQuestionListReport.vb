@@ -246,7 +246,7 @@ Public Class TTAnswerKeyQuestionListReport
         ' The check reads HTMLRationale, but the output uses the full-image-path version. It is
         ' added as markup without encoding.
         If Not String.IsNullOrEmpty(question.HTMLRationale) Then
-            _htmlString?.Append(String.Format("{0}", question.HTMLRationaleWithFullImagePaths))
+            _htmlString?.Append(question.HTMLRationaleWithFullImagePaths)
         Else
             _htmlString?.Append("-")
         End If

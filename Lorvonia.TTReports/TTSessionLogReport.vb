@@ -139,7 +139,7 @@ Public Class TTSessionLogReport
         End If
 
         Dim retVal As StringBuilder = New StringBuilder("")
-        Dim index As Integer = Nothing
+        Dim index As Integer
 
         For Each c As Char In response.Response
             ' Each digit picks a bullet. With non-numeric bullets the digit is shifted so "1" maps
@@ -256,11 +256,11 @@ Public Class TTSessionLogReport
             _htmlString?.AppendLine("</td>")
             _htmlString?.AppendLine("</tr>")
 
-            Dim logEet As TTJavaLibrary.SessionEventData = New TTJavaLibrary.SessionEventData
-            logEet.time = logEvent._time
+            Dim exportEvent As TTJavaLibrary.SessionEventData = New TTJavaLibrary.SessionEventData
+            exportEvent.time = logEvent._time
             ' Export gets the same text as the HTML, including any encoded entities.
-            logEet.text = logEvent._text
-            _exportData.sessionEvents.Add(logEet)
+            exportEvent.text = logEvent._text
+            _exportData.sessionEvents.Add(exportEvent)
         Next
 
         _htmlString?.AppendLine("</table>")
