@@ -114,14 +114,14 @@ Public Module Repository
     ''' Records a saved session in the repository's list, discovered.dat.
     ''' </summary>
     Public Sub UpdateLater(fileName As String)
-        Dim list As New TP7Migrator With {.DocumentsDirectory = DefaultMasterDirectory}
+        Dim migrator As New TP7Migrator With {.DocumentsDirectory = DefaultMasterDirectory}
         Dim listFile As String = _repositoryDataDirectory & "discovered.dat"
         Dim encryption As ILorvoniaEncryption = BuildDefaultEncryption()
         Dim files As New List(Of TTRepositoryFile)
-        If FileUtilities.Instance.FileExists(listFile) Then files = list.ReadDiscoveredFiles(listFile, encryption)
+        If FileUtilities.Instance.FileExists(listFile) Then files = migrator.ReadDiscoveredFiles(listFile, encryption)
         files.RemoveAll(Function(f) String.Equals(f.Path, fileName, StringComparison.OrdinalIgnoreCase))
         files.Add(New TTRepositoryFile(fileName, Guid.NewGuid(), Now))
-        list.WriteDiscoveredFiles(listFile, files, encryption)
+        migrator.WriteDiscoveredFiles(listFile, files, encryption)
     End Sub
 
     ''' <summary>

@@ -534,7 +534,7 @@ Friend Class TP7Migrator
         PublicMethods.SetCultureInfo()
         Dim pathTranslated As String
         Dim XmlSettings As XmlWriterSettings = New XmlWriterSettings()
-        Dim byMe As Byte()
+        Dim fileData As Byte()
         Dim stream As MemoryStream = New MemoryStream()
         XmlSettings.Indent = True
         XmlSettings.IndentChars = Space(4)
@@ -567,10 +567,10 @@ Friend Class TP7Migrator
         writer.WriteEndDocument()
         ' Flush pushes buffered XML into the stream before ToArray reads it.
         writer.Flush()
-        byMe = stream.ToArray()
-        byMe = LorvoniaFileIO.EncryptData(byMe, encryption)
+        fileData = stream.ToArray()
+        fileData = LorvoniaFileIO.EncryptData(fileData, encryption)
         ' The target is always discovered.dat in Repository._repositoryDataDirectory.
-        FileUtilities.Instance.SecureFileWrite(Repository._repositoryDataDirectory & "discovered.dat", byMe)
+        FileUtilities.Instance.SecureFileWrite(Repository._repositoryDataDirectory & "discovered.dat", fileData)
         stream.Close()
 
         PublicMethods.RestoreCultureInfo()
@@ -619,8 +619,8 @@ Friend Class TP7Migrator
                 ' The path is updated even when the source is missing or the copy failed, so
                 ' the rewritten list points at the new location.
                 file._path = newFileName
-            Catch exu As Exception
-                TTLog.LogMessage(TTLog.LogEventType.ErrorEvent, "Failed to process file '" + file.Path + "' due to " + exu.Message, exu.StackTrace)
+            Catch ex As Exception
+                TTLog.LogMessage(TTLog.LogEventType.ErrorEvent, "Failed to process file '" + file.Path + "' due to " + ex.Message, ex.StackTrace)
             End Try
         Next
     End Sub

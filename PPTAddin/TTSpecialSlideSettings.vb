@@ -126,16 +126,16 @@ Friend Class TTSpecialSlideSettings
     ''' </summary>
     Private Sub cboDemographicGroup_TextChanged(sender As Object, e As EventArgs) Handles cboDemographicGroup.TextChanged
         m_oResultSlide.DemographicGroup = cboDemographicGroup.Text
-        Dim groups = Demos.Find(Function(item As TPDemographicSlide.DemoData) item.Name = cboDemographicGroup.Text.Trim)
+        Dim demo = Demos.Find(Function(item As TPDemographicSlide.DemoData) item.Name = cboDemographicGroup.Text.Trim)
         cboDemographic.Items.Clear()
-        If groups IsNot Nothing AndAlso groups.Groups.Count > 0 Then
-            For i As Integer = 0 To groups.Groups.Count - 1 Step 1
-                cboDemographic.Items.Add(groups.Groups(i))
+        If demo IsNot Nothing AndAlso demo.Groups.Count > 0 Then
+            For i As Integer = 0 To demo.Groups.Count - 1 Step 1
+                cboDemographic.Items.Add(demo.Groups(i))
             Next
-            If Not groups.Groups.Contains(cboDemographic.Text) Then
+            If Not demo.Groups.Contains(cboDemographic.Text) Then
                 ' Setting Text raises cboDemographic_TextChanged, which saves this first value to
                 ' the slide.
-                cboDemographic.Text = groups.Groups(0)
+                cboDemographic.Text = demo.Groups(0)
             End If
         End If
     End Sub

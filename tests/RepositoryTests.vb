@@ -211,16 +211,16 @@ Public Class RepositoryTests
 
     <Fact>
     Public Sub DiscoveredPathsAreWrittenRelativeToTheMasterOrSettingsFolderAndReadBack()
-        Dim list As New TP7Migrator With {.DocumentsDirectory = Repository.DefaultMasterDirectory}
+        Dim migrator As New TP7Migrator With {.DocumentsDirectory = Repository.DefaultMasterDirectory}
         Repository._settingsBasedSessionsPath = Path.Combine(_root, "other") & Sep
         Dim files = {Path.Combine(Repository.DefaultMasterDirectory.ToUpper(), "a.dat"), Repository.SessionDirectory & "b.dat", "/elsewhere/c.dat"}.
             Select(Function(p, i) New TTRepositoryFile(p, Guid.NewGuid(), New Date(2020, 1, i + 1))).ToList()
-        list.WriteDiscoveredFiles(Nothing, files, New NoEncryption)
+        migrator.WriteDiscoveredFiles(Nothing, files, New NoEncryption)
         Dim text As String = File.ReadAllText(Repository.RepositoryDataDirectory & "discovered.dat")
         Assert.Contains(">#a.dat<", text)
         Assert.Contains(">$b.dat<", text)
         Assert.Contains(">/elsewhere/c.dat<", text)
-        Dim back = list.ReadDiscoveredFiles(Repository.RepositoryDataDirectory & "discovered.dat", New NoEncryption)
+        Dim back = migrator.ReadDiscoveredFiles(Repository.RepositoryDataDirectory & "discovered.dat", New NoEncryption)
         Assert.Equal({Path.Combine(Repository.DefaultMasterDirectory, "a.dat"), Repository._settingsBasedSessionsPath & "b.dat", "/elsewhere/c.dat"}, back.Select(Function(f) f.Path))
         Assert.Equal(files.Select(Function(f) f.RepositoryID), back.Select(Function(f) f.RepositoryID))
         Assert.Equal(files.Select(Function(f) f.DateModified), back.Select(Function(f) f.DateModified))
