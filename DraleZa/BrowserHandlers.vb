@@ -52,16 +52,16 @@ Public Class myRequestHandler
 End Class
 
 ''' <summary>
-''' Ctrl+Alt+O in the sign-in page raises OfflineShortCutPreseed.
+''' Ctrl+Alt+O in the sign-in page raises OfflineShortCutPressed.
 ''' </summary>
 Public Class myKeyboardHandler
     Implements IKeyboardHandler
 
-    Public Event OfflineShortCutPreseed()
+    Public Event OfflineShortCutPressed()
 
     Public Function OnPreKeyEvent(browserControl As IWebBrowser, windowsKeyCode As Integer, modifiers As CefEventFlags) As Boolean Implements IKeyboardHandler.OnPreKeyEvent
         If windowsKeyCode = Keys.O AndAlso modifiers = (CefEventFlags.ControlDown Or CefEventFlags.AltDown) Then
-            RaiseEvent OfflineShortCutPreseed()
+            RaiseEvent OfflineShortCutPressed()
             Return True
         End If
         Return False

@@ -51,11 +51,10 @@ Friend Class frmLogin
 
     Private Delegate Sub SwitchToOfflineDelegate(ByVal fromBrowser As Boolean)
     ''' <summary>
-    ''' This delegate is bound to ShowOfflineButton, not SwitchToOffline, so invoking it only
-    ''' reveals the bottom bar of the browser panel. The Offline button on that bar is what calls
-    ''' SwitchToOffline.
+    ''' Invoking it only reveals the bottom bar of the browser panel. The Offline button on that
+    ''' bar is what calls SwitchToOffline.
     ''' </summary>
-    Private _SwitchToOffline As New SwitchToOfflineDelegate(AddressOf ShowOfflineButton)
+    Private _ShowOfflineButton As New SwitchToOfflineDelegate(AddressOf ShowOfflineButton)
 
     Private Delegate Sub CheckPageLoadDelegate()
     Private _CheckPageLoad As New CheckPageLoadDelegate(AddressOf CheckPageLoad)
@@ -197,7 +196,7 @@ Friend Class frmLogin
         brwLogin.RequestHandler = oRequestHandler
 
         Dim keyboardHandler As New myKeyboardHandler
-        AddHandler keyboardHandler.OfflineShortCutPreseed, AddressOf OfflineShortCutPressed_Handler
+        AddHandler keyboardHandler.OfflineShortCutPressed, AddressOf OfflineShortCutPressed_Handler
         brwLogin.KeyboardHandler = keyboardHandler
 
         pnlStatus.Visible = True
@@ -428,11 +427,7 @@ Friend Class frmLogin
 
     Private Sub pnlTitle_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If (_isFormBeingDragged) Then
-            Dim _p As Point = New Point()
-            _p.X = Me.Location.X + (e.X - _mouseDownX)
-            _p.Y = Me.Location.Y + (e.Y - _mouseDownY)
-            Me.Location = _p
-            _p = Nothing
+            Me.Location = New Point(Me.Location.X + (e.X - _mouseDownX), Me.Location.Y + (e.Y - _mouseDownY))
         End If
     End Sub
 
@@ -592,7 +587,7 @@ Friend Class frmLogin
 
             ' A preset account skips sign-in entirely. Otherwise a licensed receiver is used
             ' before the saved config and the account server are tried.
-            If _userAccount IsNot Nothing Then
+            If UserAccount IsNot Nothing Then
                 loginResult = AuthenticationResult.LocalSuccess
                 StartRestoreSmallSize()
             ElseIf ResponseDevices.m_oResponseSource.ChannelManager.HasReceiverLicense Then
@@ -606,7 +601,7 @@ Friend Class frmLogin
                     TTMsgBox.ShowForm(Common.DisplayString(My.Resources.Localization.OfflineLicenseExpired, Repository.TurningPhoneNumber))
                 End If
 
-                _userAccount = ReceiverAccount
+                UserAccount = ReceiverAccount
 
                 loginResult = AuthenticationResult.LocalSuccess
                 StartRestoreSmallSize()
@@ -697,9 +692,6 @@ Friend Class frmLogin
         Dim newPen As Pen
         Dim textBrush As Brush = Branding.InfoBrush
 
-        Dim rectStartpoint As New Point(0, 0)
-        Dim rectEndPoint As New Point(0, btnContinue.DisplayRectangle.Height)
-
 
         '-----
         ' Modify the brushes used based on the state of the button
@@ -756,7 +748,7 @@ Friend Class frmLogin
             ' GUEST in any letter case signs in as guest and ignores the password.
             If UCase(txtEmail.Text) = "GUEST" Then
                 loginResult = TurningAccount.AuthenticationResult.LocalSuccess
-                _userAccount = New GuestUserAccount
+                UserAccount = New GuestUserAccount
             Else
                 Dim result As AuthenticationResult = TurningAccountLib.TurningAccount.LoginOffline(txtEmail.Text, txtPassword.Text)
                 ' Results other than these three change nothing and show no message.
@@ -943,7 +935,7 @@ Friend Class frmLogin
     End Property
 
     Private Sub OfflineShortCutPressed_Handler()
-        Invoke(_SwitchToOffline, {True})
+        Invoke(_ShowOfflineButton, {True})
     End Sub
 
     Private Sub channelmanager_DevicesChanged() Handles channelmanager.DevicesChanged
@@ -959,7 +951,7 @@ Friend Class frmLogin
                 TTMsgBox.ShowForm(Common.DisplayString(My.Resources.Localization.OfflineLicenseExpired, Repository.TurningPhoneNumber))
             End If
 
-            _userAccount = ReceiverAccount
+            UserAccount = ReceiverAccount
 
             loginResult = AuthenticationResult.LocalSuccess
             StartRestoreSmallSize()
@@ -1023,7 +1015,7 @@ Friend Class frmLogin
 
     Private Sub btnGuestMode_Click(sender As Object, e As EventArgs) Handles btnGuestMode.Click
         loginResult = TurningAccount.AuthenticationResult.LocalSuccess
-        _userAccount = New GuestUserAccount
+        UserAccount = New GuestUserAccount
     End Sub
 
     Private Sub btnGuestMode_Paint(sender As Button, e As PaintEventArgs) Handles btnGuestMode.Paint
@@ -1075,7 +1067,7 @@ Friend Class frmLogin
             ' reveals the Offline button, but 400 does not.
             If e.HttpStatusCode < 200 OrElse e.HttpStatusCode > 400 Then
                 TTLog.LogMessage(TTLog.LogEventType.Error, "Load failed '" & e.Url & "'")
-                Invoke(_SwitchToOffline, {True})
+                Invoke(_ShowOfflineButton, {True})
             Else
                 TTLog.LogMessage(TTLog.LogEventType.Information, "Loaded '" & e.Url & "'")
             End If
