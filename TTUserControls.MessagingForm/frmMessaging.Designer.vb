@@ -39,7 +39,7 @@ Partial Class frmMessaging
         '
         'txtMsgHistory
         '
-        Me.txtMsgHistory.Anchor = CType(15, System.Windows.Forms.AnchorStyles)
+        Me.txtMsgHistory.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.txtMsgHistory.BackColor = System.Drawing.SystemColors.Window
         Me.txtMsgHistory.Location = New System.Drawing.Point(12, 40)
         Me.txtMsgHistory.Name = "txtMsgHistory"
@@ -48,14 +48,14 @@ Partial Class frmMessaging
         '
         'lblRecipient
         '
-        Me.lblRecipient.Anchor = CType(6, System.Windows.Forms.AnchorStyles)
+        Me.lblRecipient.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
         Me.lblRecipient.Location = New System.Drawing.Point(12, 302)
         Me.lblRecipient.Name = "lblRecipient"
         Me.lblRecipient.Size = New System.Drawing.Size(40, 21)
         '
         'cboRecipient
         '
-        Me.cboRecipient.Anchor = CType(6, System.Windows.Forms.AnchorStyles)
+        Me.cboRecipient.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
         Me.cboRecipient.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboRecipient.Location = New System.Drawing.Point(58, 299)
         Me.cboRecipient.Name = "cboRecipient"
@@ -63,7 +63,7 @@ Partial Class frmMessaging
         '
         'txtMessage
         '
-        Me.txtMessage.Anchor = CType(14, System.Windows.Forms.AnchorStyles)
+        Me.txtMessage.Anchor = CType(((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.txtMessage.Location = New System.Drawing.Point(12, 328)
         Me.txtMessage.Multiline = True
         Me.txtMessage.Name = "txtMessage"
@@ -71,7 +71,7 @@ Partial Class frmMessaging
         '
         'btnSendMsg
         '
-        Me.btnSendMsg.Anchor = CType(10, System.Windows.Forms.AnchorStyles)
+        Me.btnSendMsg.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnSendMsg.Location = New System.Drawing.Point(318, 396)
         Me.btnSendMsg.Name = "btnSendMsg"
         Me.btnSendMsg.Size = New System.Drawing.Size(90, 27)

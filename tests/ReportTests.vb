@@ -202,8 +202,8 @@ Public Class ReportTests
     Public Sub CourseReportWithNoCourseSaysSoAndNeverExports()
         Dim report As New CourseReport With {.ExportFileName = Path.Combine(_dir, "course.html")}
         Dim html As String = Run(report)
-        Dim text As Integer = html.IndexOf("No course is loaded.")
-        Assert.InRange(text, html.IndexOf("<h1 class='reportTitle'>Course</h1>") + 1, html.IndexOf("</body>"))
+        Dim messageIndex As Integer = html.IndexOf("No course is loaded.")
+        Assert.InRange(messageIndex, html.IndexOf("<h1 class='reportTitle'>Course</h1>") + 1, html.IndexOf("</body>"))
         Assert.DoesNotContain("COURSE BODY", html)
         Assert.False(report.ExportAsHtml(html))
         Assert.False(File.Exists(report.ExportFileName))

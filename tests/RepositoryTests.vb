@@ -82,8 +82,6 @@ Public Class RepositoryTests
         File.WriteAllText(Path.Combine(folder, "repository.config"), Newtonsoft.Json.JsonConvert.SerializeObject(New RepositoryConfig With {.Encryption = encryption}))
     End Sub
 
-    ' ---- jobs ----
-
     <Theory>
     <InlineData("TTSession.dat")>
     <InlineData("TTSession.xml")>
@@ -196,8 +194,6 @@ Public Class RepositoryTests
         TTConfig.UpdateConfig()
         Assert.Equal({"EU", "g2"}, {TTConfig.DisplayName, TTConfig.GatewayUrl})
     End Sub
-
-    ' ---- rules ----
 
     <Fact>
     Public Sub GetNewPathNamesTheConvertedFiles()
